@@ -1,4 +1,4 @@
-<%@ Page language="vb" AutoEventWireup="false" Inherits="sessionstatus" enableViewState="true" CodeFile="sessionstatus.aspx.vb" ViewStateEncryptionMode="Always" %>
+<%@ Page language="vb" AutoEventWireup="false" Inherits="sessionstatus" enableViewState="true" CodeBehind="sessionstatus.aspx.vb" ViewStateEncryptionMode="Always" %>
 
 <!DOCTYPE html>
 

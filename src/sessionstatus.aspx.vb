@@ -28,9 +28,9 @@ Public Class sessionstatus
         End Get
     End Property
 
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global_asax
         Get
-            Return CType(Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Context.ApplicationInstance, Global_asax)
         End Get
     End Property
 

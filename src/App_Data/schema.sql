@@ -1,0 +1,2 @@
+CREATE TABLE UserAccounts (UserID TEXT PRIMARY KEY, MenuPinned TEXT, SelectedNavTab TEXT);
+CREATE TABLE SystemSettings (CSSStyling TEXT);
