@@ -101,7 +101,7 @@ Public Class sessionstatus
             Timer2.Enabled = False
 
             Dim sessionEndWindow As String = "top.openMyRadWindow('/help/maintenancewarning.aspx', 615, 300);"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "javascriptFunction", sessionEndWindow.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "javascriptFunction", sessionEndWindow, True)
 
         End If
 
@@ -118,7 +118,7 @@ Public Class sessionstatus
         Dim sessionEndWindow As String = "SessionEnded('');"
         ' This uses the same key and type as the maintenance warning, so only the first of the two
         ' scripts registered in one request is emitted.
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "javascriptFunction", sessionEndWindow.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "javascriptFunction", sessionEndWindow, True)
 
         ' All timers stop so the session-ended script is not raised again on later ticks.
         Timer3.Enabled = False
