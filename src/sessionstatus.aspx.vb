@@ -100,8 +100,8 @@ Public Class sessionstatus
             ' re-arming Timer3.
             Timer2.Enabled = False
 
-            Dim sessionEndWindow As String = "top.openMyRadWindow('/help/maintenancewarning.aspx', 615, 300);"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "javascriptFunction", sessionEndWindow, True)
+            Dim maintenanceWarningWindow As String = "top.openMyRadWindow('/help/maintenancewarning.aspx', 615, 300);"
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "javascriptFunction", maintenanceWarningWindow, True)
 
         End If
 
